@@ -28,6 +28,10 @@ Partial Public Class ImagePage
     ''' </summary>
     Private imageData As Stream
     Private pi As ProgressIndicator
+    ''' <summary>
+    ''' Set by InitializeComponent so that the page's XAML is loaded only once.
+    ''' </summary>
+    Private _contentLoaded As Boolean
 
     Public Sub New()
         InitializeComponent()

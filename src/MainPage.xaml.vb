@@ -28,6 +28,10 @@ Partial Public Class DetailsPage
     ''' </summary>
     Private perpage As Integer = 24
     Private pi As ProgressIndicator
+    ''' <summary>
+    ''' Set by InitializeComponent so that the page's XAML is loaded only once.
+    ''' </summary>
+    Private _contentLoaded As Boolean
 
     Public Sub New()
         InitializeComponent()
@@ -47,6 +51,8 @@ Partial Public Class DetailsPage
         pi = SystemTray.ProgressIndicator
         pi.IsVisible = True
         Dim q As String = ""
+        ' A return with Back arrives here too; the list then replaces the thumbnails shown before.
+        root.Children.Clear()
         index = 11
         Dim browser As New WebClient
         Dim targetUri As New UriBuilder("http://photo-server.example/category/" & index.ToString & "/?limit=" & perpage.ToString)
