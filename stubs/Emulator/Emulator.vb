@@ -49,10 +49,8 @@ Public Module Emulator
                               Named(page.Content).FirstOrDefault(Function(e) e.Name = words(1))?.Touch()
                           Case "press"
                               page.ApplicationBar.Buttons.Concat(page.ApplicationBar.MenuItems).FirstOrDefault(Function(i) i.Text = words(1))?.Press()
-                          Case "back"
+                          Case "back", "close"
                               If closing Then PhoneApplicationService.Current.Close() Else App.RootFrame.GoBack()
-                          Case "close"
-                              PhoneApplicationService.Current.Close()
                           Case "deactivate"
                               PhoneApplicationService.Current.Deactivate()
                           Case "activate"

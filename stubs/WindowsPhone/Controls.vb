@@ -141,8 +141,8 @@ Namespace Microsoft.Xna.Framework.Media
         End Property
 
         Public Function SavePicture(name As String, source As Stream) As Picture
-            Directory.CreateDirectory(SavedPictures)
-            Using file = IO.File.Create(Path.Combine(SavedPictures, name))
+            Dim folder = Directory.CreateDirectory(SavedPictures)
+            Using file = IO.File.Create(Path.Combine(folder.FullName, name))
                 source.CopyTo(file)
             End Using
             Return New Picture With {.Name = name}

@@ -182,8 +182,8 @@ Namespace Microsoft.Phone.Tasks
     ''' <summary>Shows the pictures in Saved Pictures, by name.</summary>
     Public Class PhotoChooserTask
         Public Sub Show()
-            Directory.CreateDirectory(MediaLibrary.SavedPictures)
-            Console.WriteLine("photo chooser: " & String.Join(", ", Directory.GetFiles(MediaLibrary.SavedPictures).Select(AddressOf Path.GetFileName).Order()))
+            Dim pictures = Directory.CreateDirectory(MediaLibrary.SavedPictures).GetFiles()
+            Console.WriteLine("photo chooser: " & String.Join(", ", pictures.Select(Function(picture) picture.Name).Order()))
         End Sub
     End Class
 End Namespace
