@@ -88,7 +88,11 @@ Partial Public Class ImagePage
 
     Private Sub AlertStringDownloaded(ByVal sender As Object, ByVal e As DownloadStringCompletedEventArgs)
         ' The whole response body is taken as the id of the next picture.
-        Me.reloadImage(e.Result)
+        If e.Error Is Nothing Then
+            Me.reloadImage(e.Result)
+        Else
+            MessageBox.Show("Network Error. Please check your internet connection")
+        End If
     End Sub
 
     Private Sub ImageDownloaded(ByVal sender As Object, ByVal e As OpenReadCompletedEventArgs)
@@ -115,6 +119,8 @@ Partial Public Class ImagePage
     End Sub
 
     Private Sub saveFile_Click()
+        ' Before a picture has arrived there is nothing to save.
+        If imageData Is Nothing Then Return
         Dim dt As DateTime = DateTime.Now()
         ' Only the millisecond part (0 to 999) varies the name. For example, a save at
         ' 12:00:05.042 gives wallpaper_42.jpg. CreateFile replaces any existing file with that
@@ -128,6 +134,8 @@ Partial Public Class ImagePage
         ' None decodes the image during SetSource instead of deferring it, so the WriteableBitmap
         ' gets real pixel dimensions.
         wb.CreateOptions = BitmapCreateOptions.None
+        ' Showing the picture read the stream to its end.
+        imageData.Position = 0
         wb.SetSource(imageData)
 
         Dim wbm = New WriteableBitmap(wb)

@@ -39,10 +39,10 @@ Partial Public Class DetailsPage
         Threading.Thread.Sleep(2000)
         Dim networkAvailable As Boolean = NetworkInterface.GetIsNetworkAvailable()
         If Not networkAvailable Then
-            ' Display a message and exit the app
+            ' Display a message and go back where there is a page to go back to; the user leaves with Back
             MessageBox.Show("Please check your Internet connection settings and try again later...", _
                             "No Internet Connection", MessageBoxButton.OK)
-            NavigationService.GoBack()
+            If NavigationService IsNot Nothing AndAlso NavigationService.CanGoBack Then NavigationService.GoBack()
         End If
         
     End Sub
@@ -125,6 +125,8 @@ Partial Public Class DetailsPage
                 End If
             Next
 
+        Else
+            MessageBox.Show("Network Error. Please check your internet connection")
         End If
     End Sub
 

@@ -47,16 +47,21 @@ Public Class EmulatorTests
     End Sub
 
     <Fact>
-    Public Sub OpenPicture_ThatTheServerNoLongerHas_ShowsANetworkError()
+    Public Sub OpenPicture_ThatTheServerNoLongerHas_ShowsANetworkError_AndSaveAndNextKeepTheAppRunning()
         Dim screen = Phone.Launch()
         Dim picture = Path.Combine(Phone.Folder, "11", "105.jpg")
+        Dim before = If(Directory.Exists(Phone.SavedPictures), Directory.GetFiles(Phone.SavedPictures), {})
         File.Move(picture, picture & ".away")
         Try
             Emulator.Command("tap image_105")
+            Assert.True(Emulator.Command("press save"))
+            Assert.True(Emulator.Command("press next"))
         Finally
             File.Move(picture & ".away", picture)
         End Try
-        Assert.Contains("message box: Network Error. Please check your internet connection", screen.ToString())
+        Assert.Contains("GET /getnext/105 404", screen.ToString())
+        Assert.Equal(2, Regex.Matches(screen.ToString(), "message box: Network Error. Please check your internet connection").Count)
+        Assert.Equal(before, If(Directory.Exists(Phone.SavedPictures), Directory.GetFiles(Phone.SavedPictures), {}))
     End Sub
 
     <Fact>

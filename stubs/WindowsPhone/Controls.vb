@@ -91,9 +91,8 @@ Namespace System.Windows.Media.Imaging
             End Get
         End Property
 
-        ''' <summary>Decodes the picture in the stream, read from its start.</summary>
+        ''' <summary>Decodes the picture in the stream, read from where the stream stands.</summary>
         Public Sub SetSource(streamSource As Stream)
-            streamSource.Position = 0
             Bitmap = SKBitmap.Decode(New SKManagedStream(streamSource, False))
         End Sub
     End Class

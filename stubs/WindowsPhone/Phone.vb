@@ -32,6 +32,12 @@ Namespace System.Windows.Navigation
             Return frame.Navigate(source)
         End Function
 
+        Public ReadOnly Property CanGoBack As Boolean
+            Get
+                Return frame.CanGoBack
+            End Get
+        End Property
+
         Public Sub GoBack()
             frame.GoBack()
         End Sub
