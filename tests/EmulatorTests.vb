@@ -50,7 +50,7 @@ Public Class EmulatorTests
     Public Sub OpenPicture_ThatTheServerNoLongerHas_ShowsANetworkError_AndSaveAndNextKeepTheAppRunning()
         Dim screen = Phone.Launch()
         Dim picture = Path.Combine(Phone.Folder, "11", "105.jpg")
-        Dim before = If(Directory.Exists(Phone.SavedPictures), Directory.GetFiles(Phone.SavedPictures), {})
+        Dim before = Phone.SavedFiles()
         File.Move(picture, picture & ".away")
         Try
             Emulator.Command("tap image_105")
@@ -61,7 +61,7 @@ Public Class EmulatorTests
         End Try
         Assert.Contains("GET /getnext/105 404", screen.ToString())
         Assert.Equal(2, Regex.Matches(screen.ToString(), "message box: Network Error. Please check your internet connection").Count)
-        Assert.Equal(before, If(Directory.Exists(Phone.SavedPictures), Directory.GetFiles(Phone.SavedPictures), {}))
+        Assert.Equal(before, Phone.SavedFiles())
     End Sub
 
     <Fact>
@@ -74,10 +74,10 @@ Public Class EmulatorTests
 
     <Fact>
     Public Sub Save_PutsTheShownPictureIntoSavedPicturesAsJpeg()
-        Dim before = If(Directory.Exists(Phone.SavedPictures), Directory.GetFiles(Phone.SavedPictures), {})
+        Dim before = Phone.SavedFiles()
         Dim output = Phone.Run("tap image_103", "press save")
         Assert.Contains("message box: Your selected picture has been saved into Pictures -> Album -> Saved Pictures.", output)
-        Dim saved = Assert.Single(Directory.GetFiles(Phone.SavedPictures).Except(before))
+        Dim saved = Assert.Single(Phone.SavedFiles().Except(before))
         Assert.Matches("^wallpaper_\d{1,3}\.jpg$", Path.GetFileName(saved))
         Using codec = SKCodec.Create(saved)
             Assert.Equal(SKEncodedImageFormat.Jpeg, codec.EncodedFormat)

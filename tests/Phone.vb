@@ -57,6 +57,11 @@ Public Module Phone
         Return screen.ToString()
     End Function
 
+    ''' <summary>The files in Saved Pictures now.</summary>
+    Public Function SavedFiles() As String()
+        Return Directory.GetFiles(Directory.CreateDirectory(SavedPictures).FullName)
+    End Function
+
     ''' <summary>The screen printed last.</summary>
     Public Function LastScreen(output As String) As String
         Return Regex.Split(output, "(?m)^(?=page )").Last()
