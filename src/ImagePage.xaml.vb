@@ -146,7 +146,7 @@ Partial Public Class ImagePage
         ' Reopened for reading so the media library copies the finished file from its start.
         stream = store.OpenFile(filename, FileMode.Open, FileAccess.Read)
         Dim library As MediaLibrary = New MediaLibrary()
-        Dim pic As Picture = library.SavePicture(filename, stream)
+        library.SavePicture(filename, stream)
 
         MessageBox.Show("Your selected picture has been saved into Pictures -> Album -> Saved Pictures. Go there, hold your finger over the picture and choose [Use as Wallpaper]")
         stream.Close()

@@ -50,7 +50,6 @@ Partial Public Class DetailsPage
     Protected Overrides Sub OnNavigatedTo(ByVal e As System.Windows.Navigation.NavigationEventArgs)
         pi = SystemTray.ProgressIndicator
         pi.IsVisible = True
-        Dim q As String = ""
         ' A return with Back arrives here too; the list then replaces the thumbnails shown before.
         root.Children.Clear()
         index = 11
