@@ -130,15 +130,15 @@ Partial Public Class ImagePage
         Dim store As IsolatedStorageFile = IsolatedStorageFile.GetUserStoreForApplication()
         Dim stream As IsolatedStorageFileStream = store.CreateFile(filename)
 
-        Dim wb As New BitmapImage()
+        Dim bmp As New BitmapImage()
         ' None decodes the image during SetSource instead of deferring it, so the WriteableBitmap
         ' gets real pixel dimensions.
-        wb.CreateOptions = BitmapCreateOptions.None
+        bmp.CreateOptions = BitmapCreateOptions.None
         ' Showing the picture read the stream to its end.
         imageData.Position = 0
-        wb.SetSource(imageData)
+        bmp.SetSource(imageData)
 
-        Dim wbm = New WriteableBitmap(wb)
+        Dim wbm = New WriteableBitmap(bmp)
         ' Re-encodes at the full decoded size with JPEG quality 85 out of 100.
         wbm.SaveJpeg(stream, wbm.PixelWidth, wbm.PixelHeight, 0, 85)
         stream.Close()

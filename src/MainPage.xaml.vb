@@ -22,7 +22,7 @@ Partial Public Class DetailsPage
     ''' <summary>
     ''' Category number used in both list requests. OnNavigatedTo sets it to 11.
     ''' </summary>
-    Private index As Integer
+    Private category As Integer
     ''' <summary>
     ''' Number of entries asked for in each list request.
     ''' </summary>
@@ -52,9 +52,9 @@ Partial Public Class DetailsPage
         pi.IsVisible = True
         ' A return with Back arrives here too; the list then replaces the thumbnails shown before.
         root.Children.Clear()
-        index = 11
+        category = 11
         Dim browser As New WebClient
-        Dim targetUri As New UriBuilder("http://photo-server.example/category/" & index.ToString & "/?limit=" & perpage.ToString)
+        Dim targetUri As New UriBuilder("http://photo-server.example/category/" & category.ToString & "/?limit=" & perpage.ToString)
         AddHandler browser.DownloadStringCompleted, AddressOf Me.AlertStringDownloaded
         browser.DownloadStringAsync(targetUri.Uri)
 
@@ -65,7 +65,7 @@ Partial Public Class DetailsPage
             ' Every run of digits anywhere in the response is treated as an id.
             Dim regex As New Regex("\d+")
             Dim ids As MatchCollection = regex.Matches(e.Result)
-            Dim cl As Integer = 0
+            Dim column As Integer = 0
             ' set the size of the row
             Dim stackHeight As Integer
 
@@ -90,37 +90,37 @@ Partial Public Class DetailsPage
                     Dim url As String = "http://photo-server.example/thumbnail/" & ids(a).Value & "/" & docWidth.ToString & "/" & stackHeight.ToString & "/"
 
                     Dim uri As New Uri(url, UriKind.Absolute)
-                    Dim tb As Image = New Image()
-                    AddHandler tb.MouseLeftButtonDown, AddressOf Me.DisplayDetail
-                    AddHandler tb.ImageOpened, AddressOf Me.ImageLoaded
+                    Dim thumbnail As Image = New Image()
+                    AddHandler thumbnail.MouseLeftButtonDown, AddressOf Me.DisplayDetail
+                    AddHandler thumbnail.ImageOpened, AddressOf Me.ImageLoaded
 
 
-                    ' cl counts the thumbnails in the current row. At 4 a new horizontal panel
+                    ' column counts the thumbnails in the current row. At 4 a new horizontal panel
                     ' starts, so 10 ids give rows of 4, 4 and 2.
-                    If cl = cols Then
-                        cl = 0
+                    If column = cols Then
+                        column = 0
                         sp = New StackPanel()
                         sp.Orientation = Orientation.Horizontal
                         root.Children.Add(sp)
                     End If
-                    sp.Children.Add(tb)
-                    tb.Stretch = Stretch.None
+                    sp.Children.Add(thumbnail)
+                    thumbnail.Stretch = Stretch.None
 
-                    tb.HorizontalAlignment = System.Windows.HorizontalAlignment.Left
-                    tb.VerticalAlignment = System.Windows.VerticalAlignment.Top
-                    If cl > cols Then
-                        cl = 0
+                    thumbnail.HorizontalAlignment = System.Windows.HorizontalAlignment.Left
+                    thumbnail.VerticalAlignment = System.Windows.VerticalAlignment.Top
+                    If column > cols Then
+                        column = 0
                     Else
-                        cl = cl + 1
+                        column = column + 1
                     End If
-                    tb.Margin = New Thickness(0, 3, 10, 7)
+                    thumbnail.Margin = New Thickness(0, 3, 10, 7)
                     ' The name carries the id after the underscore, for example "image_101".
                     ' DisplayDetail splits on "_" to recover it.
-                    tb.Name = "image_" & ids(a).ToString()
+                    thumbnail.Name = "image_" & ids(a).ToString()
                     Dim bi As New BitmapImage(uri)
-                    tb.Width = docWidth
-                    tb.Height = stackHeight
-                    tb.Source = bi
+                    thumbnail.Width = docWidth
+                    thumbnail.Height = stackHeight
+                    thumbnail.Source = bi
                 End If
             Next
 
@@ -136,7 +136,7 @@ Partial Public Class DetailsPage
         ' to them.
         root.Children.Clear()
         Dim browser As New WebClient
-        Dim targetUri As New UriBuilder("http://photo-server.example/category/" & index.ToString & "/?limit=" & perpage.ToString)
+        Dim targetUri As New UriBuilder("http://photo-server.example/category/" & category.ToString & "/?limit=" & perpage.ToString)
         AddHandler browser.DownloadStringCompleted, AddressOf Me.AlertStringDownloaded
         browser.DownloadStringAsync(targetUri.Uri)
     End Sub
@@ -146,8 +146,8 @@ Partial Public Class DetailsPage
         Dim im As Image = CType(sender, Image)
         ' Takes the text after the first underscore, which depends on the naming set when the
         ' thumbnail was built.
-        Dim ids As String = im.Name.Split("_"c)(1)
-        NavigationService.Navigate(New Uri("/ImagePage.xaml?id=" & ids, UriKind.Relative))
+        Dim id As String = im.Name.Split("_"c)(1)
+        NavigationService.Navigate(New Uri("/ImagePage.xaml?id=" & id, UriKind.Relative))
 
     End Sub
 
